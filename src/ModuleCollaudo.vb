@@ -5,7 +5,7 @@ Imports Ivi.Visa.Interop
 ''' </summary>
 Module ModuleCollaudo
     Public rm As ResourceManager
-    Public ConnessioneLAN As FormattedIO488
+    Public ConnessioneLAN As New FormattedIO488
     Public msg As IMessage
     Public IP_ADDRESS As String
     Public connessoETL As Boolean = False
@@ -18,8 +18,7 @@ Module ModuleCollaudo
 
     ''' <summary>
     ''' Opens the VISA session at Indirizzo with a 15000 ms open timeout and no lock, then applies
-    ''' the wide-band default view. ConnessioneLAN must already exist, because only its IO session
-    ''' is replaced here.
+    ''' the wide-band default view. Only the IO session of ConnessioneLAN is replaced here.
     ''' </summary>
     Public Sub ConnettiETL(ByVal Indirizzo As String)
         Try

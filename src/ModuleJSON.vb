@@ -275,16 +275,18 @@ Module ModuleJSON
                 ' Post
                 Dim sw As StreamWriter = New StreamWriter(req.GetRequestStream(), System.Text.Encoding.ASCII)
                 sw.Write(json)
-                ' Returns on the first successful Close. The meter's reply is never read.
+                ' Leaves the loop on the first successful Close, then takes the meter's reply and
+                ' closes it; a reply that does not come throws outside the loop.
                 Do
                     Try
                         sw.Close()
-                        req = Nothing
-                        Exit Sub
+                        Exit Do
                     Catch ex As Exception
 
                     End Try
                 Loop
+                req.GetResponse().Close()
+                req = Nothing
             Catch ex As Exception
                 MsgBox("TIMEOUT IN SCRITTURA")
                 Exit Sub
