@@ -275,16 +275,9 @@ Module ModuleJSON
                 ' Post
                 Dim sw As StreamWriter = New StreamWriter(req.GetRequestStream(), System.Text.Encoding.ASCII)
                 sw.Write(json)
-                ' Leaves the loop on the first successful Close, then takes the meter's reply and
-                ' closes it; a failed Close or a reply that does not come throws to the report below.
-                Do
-                    Try
-                        sw.Close()
-                        Exit Do
-                    Catch ex As Exception
-                        Throw
-                    End Try
-                Loop
+                ' Sends the body, then takes the meter's reply and closes it; a failed Close or a
+                ' reply that does not come throws to the report below.
+                sw.Close()
                 req.GetResponse().Close()
                 req = Nothing
             Catch ex As Exception
