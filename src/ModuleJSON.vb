@@ -424,11 +424,9 @@ Module ModuleJSON
     Public Function ReadJSON_Misure(ByVal ipaddr As String) As String
         Dim request As HttpWebRequest = Nothing
         Dim response As HttpWebResponse = Nothing
-        Dim json As New JavaScriptSerializer()
         Dim strResult As String = ""
         Dim str As String
         Dim attempts As Byte
-        Dim result As String
         Dim reader As StreamReader
 
         Dim requestUrl As String = Nothing
@@ -459,8 +457,7 @@ Module ModuleJSON
                     If attempts < 3 Then
                         MsgBox("TIMEOUT #" & attempts)
                     Else
-                        result = "TIMEOUT"
-                        Return result
+                        Return "TIMEOUT"
                     End If
                 End Try
             Loop
